@@ -336,10 +336,11 @@ Partial Friend Class MRFruttaDolce
                     d3dFont_BIG.DrawText(MRsprite, "OK", New Rectangle(320, 520, 116, 55), DrawTextFormat.Center, Color.White)
                     MRsprite.Draw(MRB(5).TextureX, Vector3.Empty, New Vector3(MRB(5).X, MRB(5).y, 0), Color.White.ToArgb)
             End Select
-            ' Button 5 is left out here because screens 2 to 4 draw it themselves.
+            ' Button 5 is left out here because screens 2 to 4 draw it themselves, and button 4
+            ' (Exit) shows only on the menu, as it shares button 5's place.
             If MainScreen < 5 Then
                 For xx As Integer = 0 To 4
-                    If MRB(xx).visible Then
+                    If MRB(xx).visible And (xx < 4 Or MainScreen < 2) Then
                         MRsprite.Draw(MRB(xx).TextureX, Vector3.Empty, New Vector3(MRB(xx).X, MRB(xx).y, 0), Color.White.ToArgb)
                     End If
                 Next

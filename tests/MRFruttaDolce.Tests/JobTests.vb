@@ -102,10 +102,16 @@ Public Class JobTests
             Add_Score(5, 2)
             Add_Score(9, 1)
             lscore.Clear()
+            ' The phone's screen, as the maximized window has it.
+            frm.ClientSize = New Size(480, 640)
             Tap(frm, 200, 290)
             Assert.Equal(2, Screen(frm))
             Assert.StartsWith("9|1|", lscore(0).ToString)
             Assert.StartsWith("5|2|", lscore(1).ToString)
+            ' The return button, not the exit button at the same place, shows on the screen.
+            Dim frame As Bitmap = CType(Field(Field(frm, "MRDevice"), "frame"), Bitmap)
+            Dim returnArt As Bitmap = CType(Field(Buttons(frm)(5).TextureX, "Image"), Bitmap)
+            Assert.Equal(returnArt.GetPixel(5, 5), frame.GetPixel(20, 600))
             Tap(frm, 80, 600)
             Assert.Equal(0, Screen(frm))
         End Using
