@@ -418,8 +418,8 @@ Class Game_Structure
             x2 = Int((Ball_X + 2) / 40)
             y2 = Int((Ball_Y + 2) / 40)
             ' Only live fruits (0 to 9) stop the ball, so it passes through cells that are already
-            ' vanishing.
-            If (Grid(x2, y2) >= 0 And Grid(x2, y2) <= 9) Then
+            ' vanishing, and through rows below GridMax_Y, which hold no fruit.
+            If y2 <= GridMax_Y And (Grid(x2, y2) >= 0 And Grid(x2, y2) <= 9) Then
                 Grid(x2, y2) = 10
                 Ball_Stato = 0 ' ferma la palla
             End If
