@@ -112,17 +112,17 @@ Partial Friend Class MRFruttaDolce
         Try
             ' All layout coordinates assume a 480 x 640 surface, the size these backgrounds are
             ' loaded at.
-            MRBackMenu = CType(MRLib.Load_Texture_Stream(MRDevice, My.Resources.Menu_Back, 480, 640, System.Drawing.Imaging.ImageFormat.Jpeg), Texture)
-            MRBackGame = CType(MRLib.Load_Texture_Stream(MRDevice, My.Resources.Game_Back, 480, 640, System.Drawing.Imaging.ImageFormat.Jpeg), Texture)
-            ButEmpty = CType(MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_empty, 56, 55, System.Drawing.Imaging.ImageFormat.Jpeg), Texture)
-            ButCanc = CType(MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_canc, 56, 55, System.Drawing.Imaging.ImageFormat.Jpeg), Texture)
-            ButOK = CType(MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_OK, 116, 55, System.Drawing.Imaging.ImageFormat.Jpeg), Texture)
-            MRB(0).TextureX = CType(MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_new, 300, 90, System.Drawing.Imaging.ImageFormat.Jpeg), Texture)
-            MRB(1).TextureX = CType(MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_Scores, 300, 90, System.Drawing.Imaging.ImageFormat.Jpeg), Texture)
-            MRB(2).TextureX = CType(MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_info, 300, 90, System.Drawing.Imaging.ImageFormat.Jpeg), Texture)
-            MRB(3).TextureX = CType(MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_licenses, 300, 90, System.Drawing.Imaging.ImageFormat.Jpeg), Texture)
-            MRB(4).TextureX = CType(MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_Exit, 150, 50, System.Drawing.Imaging.ImageFormat.Jpeg), Texture)
-            MRB(5).TextureX = CType(MRLib.Load_Texture_Stream(MRDevice, My.Resources.menu_Return, 150, 50, System.Drawing.Imaging.ImageFormat.Jpeg), Texture)
+            MRBackMenu = MRLib.Load_Texture_Stream(MRDevice, My.Resources.Menu_Back, 480, 640, System.Drawing.Imaging.ImageFormat.Jpeg)
+            MRBackGame = MRLib.Load_Texture_Stream(MRDevice, My.Resources.Game_Back, 480, 640, System.Drawing.Imaging.ImageFormat.Jpeg)
+            ButEmpty = MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_empty, 56, 55, System.Drawing.Imaging.ImageFormat.Jpeg)
+            ButCanc = MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_canc, 56, 55, System.Drawing.Imaging.ImageFormat.Jpeg)
+            ButOK = MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_OK, 116, 55, System.Drawing.Imaging.ImageFormat.Jpeg)
+            MRB(0).TextureX = MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_new, 300, 90, System.Drawing.Imaging.ImageFormat.Jpeg)
+            MRB(1).TextureX = MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_Scores, 300, 90, System.Drawing.Imaging.ImageFormat.Jpeg)
+            MRB(2).TextureX = MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_info, 300, 90, System.Drawing.Imaging.ImageFormat.Jpeg)
+            MRB(3).TextureX = MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_licenses, 300, 90, System.Drawing.Imaging.ImageFormat.Jpeg)
+            MRB(4).TextureX = MRLib.Load_Texture_Stream(MRDevice, My.Resources.Button_Exit, 150, 50, System.Drawing.Imaging.ImageFormat.Jpeg)
+            MRB(5).TextureX = MRLib.Load_Texture_Stream(MRDevice, My.Resources.menu_Return, 150, 50, System.Drawing.Imaging.ImageFormat.Jpeg)
             MRG.Load_Game_sprite(MRDevice)
         Catch ce As Exception
             Close_Directx(True)
