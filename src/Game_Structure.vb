@@ -267,8 +267,6 @@ Class Game_Structure
     End Sub
 
     Public Sub Draw_Game(ByVal spr1 As Sprite)
-        Dim times As Integer
-        times = DateDiff(DateInterval.Second, time1, time2)
         Dim x1 As Integer
         Dim y1 As Integer
         ' Rows are drawn from the bottom row up to row 0.
@@ -558,11 +556,9 @@ Class Game_Structure
     ''' </summary>
     Public Sub moveDown(ByVal x1 As Integer, ByVal y1 As Integer)
         Set_Grid(x1, y1, 0)
-        Dim temp As Integer
         Dim y As Integer
         For y = y1 To 1 Step -1
-            temp = Get_Grid(x1, y - 1)
-            Set_Grid(x1, y, temp)
+            Set_Grid(x1, y, Get_Grid(x1, y - 1))
         Next
         Set_Grid(x1, 0, 0)
     End Sub

@@ -305,7 +305,6 @@ Partial Friend Class MRFruttaDolce
                     MRsprite.Draw(MRB(5).TextureX, Vector3.Empty, New Vector3(MRB(5).X, MRB(5).y, 0), Color.White.ToArgb)
                 Case 3
                     d3dFont_Med.DrawText(MRsprite, "Information", New Rectangle(0, 150, 480, 60), DrawTextFormat.Center, Color.White)
-                    Dim MRTXT As String = ""
 
                     d3dFont_Med.DrawText(MRsprite, My.Resources.String_Information, New Rectangle(2, 202, 480, 400), DrawTextFormat.Center, Color.DarkBlue)
                     d3dFont_Med.DrawText(MRsprite, My.Resources.String_Information, New Rectangle(0, 200, 480, 400), DrawTextFormat.Center, Color.White)
