@@ -215,7 +215,7 @@ Class Game_Structure
         ' Sheet cell for an index: row is n \ 5 and column is n mod 5. Index 16 gives row 3,
         ' column 1, at pixel (40, 120). Indices 15 and 16 are the ball sprites.
         Dim row As Integer = Int(num1 / 5)
-        Dim coll As Integer = Int(num1 Mod 5)
+        Dim coll As Integer = num1 Mod 5
         GetLandSpr = New Rectangle(coll * SprW, row * SprW, SprW, SprH)
 
     End Function
