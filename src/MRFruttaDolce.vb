@@ -385,7 +385,7 @@ Partial Friend Class MRFruttaDolce
         End If
         If keyg.KeyData = (Keys.F23) Then MRG.shoot()
     End Sub 'OnKeyDown
-    Private Sub PGame_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
+    Private Sub MRFruttaDolce_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
         Dim MRx As Integer = e.X
         Dim MRy As Integer = e.Y
         ' Renders one frame first, so the hit tests use the button positions just drawn.
