@@ -187,7 +187,8 @@ Public Class LicenceAndFileTests
         STR_License = "0123456789ABCD"
         Assert.False(ck1())
         Dim days As Integer = Check_shareware()
-        Dim first As Date = CDate(Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft").GetValue("MRFruttaDolce"))
+        ' The key as License.vb names it: on a first run Mono holds the new value only under that name.
+        Dim first As Date = CDate(Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\\Microsoft").GetValue("MRFruttaDolce"))
         Assert.Equal(Math.Max(0, 1 - CInt(DateDiff(DateInterval.Day, first, Today))), days)
         STR_License = ""
         Assert.False(ck1())
